@@ -72,9 +72,9 @@ Public Class frmTelUpdatePeldadexEmailSettings
         UpdateProgress("Finished!")
         'Try and send an email to Peldadex to notify update is complete whether successful or not
         Try
-            ' The last changed folder supplies the practice name, while lstPaths (every folder
-            ' found) fills the folder count and list in the body.
-            SendSuccessEmail(lstFoldersUpdated.Last, lstPaths)
+            ' The last changed folder supplies the practice name, and the changed folders fill the
+            ' folder count and list in the body.
+            SendSuccessEmail(lstFoldersUpdated.Last, lstFoldersUpdated)
         Catch ex As Exception
             MessageBox.Show("All settings have now been changed, but there was an issue sending a test email to Peldadex - there may be another issue with your email service." & vbCrLf & vbCrLf & ex.Message & vbCrLf & vbCrLf & "Please contact Peldadex Systems support if you are experiencing further email problems.", "Thanks for your help!", MessageBoxButtons.OK, MessageBoxIcon.Warning)
             Application.Exit()
