@@ -13,7 +13,7 @@ Public Class FormTests
 
     Private Shared Sub Lay(strFolder As String, strFile As String, strText As String)
         Directory.CreateDirectory(strFolder)
-        If strFile <> "" Then File.WriteAllText(strFolder & "\" & strFile, strText)
+        File.WriteAllText(strFolder & "\" & strFile, strText)
     End Sub
 
     Private Shared Function WaitUntilReady(frm As frmTelUpdatePeldadexEmailSettings) As Double
@@ -81,7 +81,7 @@ Public Class FormTests
     Public Sub UpdateFixesOldLineWritesMissingFileLeavesRightOneAndMailsTheUpdated()
         NewDrives()
         Lay("C:\/televet1", "smtp.ini", strOldFile)
-        Lay("D:\/televet2", "", "")
+        Directory.CreateDirectory("D:\/televet2")
         Lay("C:\/televet3", "smtp.ini", strRightFile)
         Dim lstMails = Mails()
 
@@ -89,8 +89,9 @@ Public Class FormTests
 
         Assert.Equal("SMTP server=auth.smtp.oneandone.co.uk" & vbCrLf & strRightFile, File.ReadAllText("C:\/televet1\SMTP.ini"))
         Assert.Equal(strOldFile, File.ReadAllText(Assert.Single(Backups("televet1"))))
-        Assert.Contains("SMTP server=auth.smtp.oneandone.co.uk" & vbCrLf, File.ReadAllText("D:\/televet2\SMTP.ini"))
-        Assert.EndsWith(vbCrLf & strRightFile, File.ReadAllText("D:\/televet2\SMTP.ini"))
+        Dim strWritten = File.ReadAllText("D:\/televet2\SMTP.ini")
+        Assert.Contains("SMTP server=auth.smtp.oneandone.co.uk" & vbCrLf, strWritten)
+        Assert.EndsWith(vbCrLf & strRightFile, strWritten)
         Assert.Equal(strRightFile, File.ReadAllText("C:\/televet3\smtp.ini"))
         Assert.Empty(Backups("televet3"))
         Dim strMail = NewMail(lstMails)
@@ -121,7 +122,7 @@ Public Class FormTests
         For Each c In {({"Practice Name=Vale Vets", "Vale Vets"}), ({"Town=Vale" & vbCrLf & " practice name = Hill Vets=Ltd ", "Hill Vets"}), ({"Practice Name= ", Environment.MachineName})}
             NewDrives()
             Lay("C:\/televet1", "smtp.ini", strOldFile)
-            File.WriteAllText("C:\/televet1\pracdets.ini", c(0))
+            Lay("C:\/televet1", "pracdets.ini", c(0))
             Dim lstMails = Mails()
             Assert.Equal("Thanks for your help!", RunJob())
             Dim strMail = NewMail(lstMails)
