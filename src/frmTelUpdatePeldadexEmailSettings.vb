@@ -50,6 +50,7 @@ Public Class frmTelUpdatePeldadexEmailSettings
 
         'Process all televet folders on computer
         Dim lstFoldersUpdated As New List(Of String)
+        Dim blnUpdateFailed As Boolean = False
         For Each p In lstPaths
 
             'If SMTP.ini is missing write it and skip processing this folder
@@ -60,11 +61,11 @@ Public Class frmTelUpdatePeldadexEmailSettings
 
             'If the SMTP.ini file exists and requires updating, carry out update
             If UpdateRequired(p) Then
-                If UpdateSMTPinFolder(p) Then lstFoldersUpdated.Add(p) 'If update is successful, add to list of updated folders
+                If UpdateSMTPinFolder(p) Then lstFoldersUpdated.Add(p) Else blnUpdateFailed = True 'If update is successful, add to list of updated folders
             End If ' End update required
         Next
         If lstFoldersUpdated.Count = 0 Then
-            MessageBox.Show("No changes required, your settings are already correct - thanks for your help.", "Thanks", MessageBoxButtons.OK, MessageBoxIcon.Information)
+            If Not blnUpdateFailed Then MessageBox.Show("No changes required, your settings are already correct - thanks for your help.", "Thanks", MessageBoxButtons.OK, MessageBoxIcon.Information)
             Application.Exit()
             Exit Sub
         End If
@@ -192,9 +193,15 @@ Public Class frmTelUpdatePeldadexEmailSettings
         smtp.Host = "auth.smtp.oneandone.co.uk"
         smtp.Credentials = New Net.NetworkCredential("notify@mailhost.example", "SMTP_PASSWORD_PLACEHOLDER")
         smtp.Port = CInt("25")
+        smtp.EnableSsl = True
 
         ' Send throws on any failure, and the caller turns that into a warning.
-        smtp.Send(message)
+        Try
+            smtp.Send(message)
+        Finally
+            smtp.Dispose()
+            message.Dispose()
+        End Try
     End Sub
 
     Private Sub ReportError(strError As String)
