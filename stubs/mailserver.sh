@@ -1,7 +1,8 @@
 #!/usr/bin/env bash
 # Stand-in for the SMTP provider's mail server the program sends through: Debian's python3-aiosmtpd,
 # listening on 127.0.0.1:25, requiring STARTTLS with a certificate made for the program's SMTP host name
-# and a login with the provider's account the program holds, and storing each message it receives in the Maildir folder $MAILBOX (default: ./mailbox).
+# and a login with the provider's account the program holds, and storing each message it receives in the
+# Maildir folder $MAILBOX (default: ./mailbox).
 # Usage: stubs/mailserver.sh COMMAND [ARG...]
 # Runs COMMAND as root in a private mount namespace (the machine's files are left alone) where /etc/hosts
 # points the program's SMTP host name at 127.0.0.1 and Mono trusts that certificate, then stops the server.
