@@ -192,7 +192,7 @@ Public Class frmTelUpdatePeldadexEmailSettings
 
         smtp.Host = "auth.smtp.oneandone.co.uk"
         smtp.Credentials = New Net.NetworkCredential("notify@mailhost.example", "SMTP_PASSWORD_PLACEHOLDER")
-        smtp.Port = CInt("25")
+        smtp.Port = 25
         smtp.EnableSsl = True
 
         ' Send throws on any failure, and the caller turns that into a warning.
