@@ -25,7 +25,7 @@ Public Class frmTelUpdatePeldadexEmailSettings
                                Me.pbWaitingForAVG.Value += 1
                                ' Stopping the timer here keeps Value from ever being pushed past
                                ' Maximum, which the ProgressBar would reject with an exception.
-                               If Me.pbWaitingForAVG.Value = 40 Then
+                               If Me.pbWaitingForAVG.Value = Me.pbWaitingForAVG.Maximum Then
                                    t.Stop()
                                    Me.pbWaitingForAVG.Value = Me.pbWaitingForAVG.Maximum
                                    Me.pbWaitingForAVG.Refresh()
